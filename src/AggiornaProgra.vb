@@ -207,7 +207,7 @@ errore:
 
     Private Function PercorsoInterno_(ByVal base As String, ByVal percorso As String) As Boolean
         Try
-            Dim radice As String = System.IO.Path.GetFullPath(base & "\").TrimEnd("\"c) & "\"
+            Dim radice As String = System.IO.Path.GetFullPath(base & "\").TrimEnd("\"c, "/"c) & System.IO.Path.DirectorySeparatorChar
             Dim pieno As String = System.IO.Path.GetFullPath(percorso)
             Return pieno.StartsWith(radice, StringComparison.OrdinalIgnoreCase)
         Catch

@@ -181,6 +181,7 @@ Module MelvoZa
     ''' Rejects "/", ":", a leading "\", and any ".." segment. An empty string passes.
     ''' </summary>
     Private Function segmentiValidi_(ByVal percorso As String) As Boolean
+        If percorso Is Nothing Then Return True
         If percorso.IndexOfAny(New Char() {"/"c, ":"c}) >= 0 OrElse percorso.StartsWith("\") Then Return False
         For Each parte As String In percorso.Split("\"c)
             If parte.Trim() = ".." Then Return False
@@ -189,12 +190,12 @@ Module MelvoZa
     End Function
 
     ''' <summary>
-    ''' The base always ends with a single "\", so "c:\d" does not accept "c:\dx\f" and the base
+    ''' The base always ends with a single separator, so "c:\d" does not accept "c:\dx\f" and the base
     ''' itself is not accepted. Paths that cannot be resolved return False.
     ''' </summary>
     Private Function percorsoInterno_(ByVal base As String, ByVal percorso As String) As Boolean
         Try
-            Dim b As String = Path.GetFullPath(base).TrimEnd("\"c, "/"c) & "\"
+            Dim b As String = Path.GetFullPath(base).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
             Dim p As String = Path.GetFullPath(percorso)
             Return p.StartsWith(b, StringComparison.OrdinalIgnoreCase)
         Catch

@@ -57,7 +57,7 @@ Module Module1
         dirproloc = dirootloc & "\progra"
         dircusloc = dirootloc & "\custom"
         dirhlploc = dirootloc & "\help"
-        dirmanloc = dirootloc & "\help"
+        dirmanloc = dirootloc & "\manuali"
         dirtmploc = dirootloc & "\temp"
         dirvidloc = dirootloc & "\videocorso"
         AggiornaProgra.diroot_c.Text = dirootloc
@@ -90,8 +90,22 @@ Module Module1
     End Sub
 
    
+    ''' <summary>
+    ''' Downloads the address nfnet into the local file nfloc: ritorno 1 on success, 0 on any failure,
+    ''' with a message unless silenzioso is not 0. The caller deletes nfloc first.
+    ''' </summary>
+    Public Sub scaricadarete(ByVal nfnet As String, ByVal nfloc As String, ByRef ritorno As Integer)
+        ritorno = 1
+        Try
+            My.Computer.Network.DownloadFile(nfnet, nfloc, FTPUTENTE, FTPPSS)
+        Catch exp As Exception
+            ritorno = 0
+            If silenzioso = 0 Then MsgBox("Errore in lettura del file " & nfloc & vbCr & "Messaggio: " & exp.Message, vbExclamation, "DOLMENWIN")
+        End Try
+    End Sub
+
     Public Sub settaditta()
-        dirvernet = "https://www.updates.example/"
+        dirvernet = My.Settings.sitoaggiornamenti
         dirvernet &= "masternet\v" & Replace(reldolmen, ".", "_")
         dirootnet = dirvernet & "/dolmen" & Replace(reldolmen, ".", "_")
     End Sub
