@@ -34,7 +34,7 @@ Public Class AvvioTest
                           End Using
                           Assert.Equal("nuovo", Leggi(radice, "agginternet.exe.tmp"))
                           Assert.False(File.Exists(Path.Combine(radice, "agginternet.exe")))
-                          Assert.False(Directory.Exists(Path.Combine(radice, "progra")) AndAlso File.Exists(Path.Combine(radice, "progra", "anagrafica.txt")))
+                          Assert.False(File.Exists(Path.Combine(radice, "progra", "anagrafica.txt")))
                       End Sub)
     End Sub
 End Class
