@@ -39,7 +39,7 @@ Friend Module Aiuti
 
     ' Runs azione while the update site stand-in publishes cartella at SITO.
     Sub ConSito(cartella As String, azione As Action)
-        Dim avvio As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sito.exe") & """ """ & cartella & """ 18431")
+        Dim avvio As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sito.exe") & """ """ & cartella & """ " & New Uri(SITO).Port)
         avvio.UseShellExecute = False
         avvio.RedirectStandardOutput = True
         Using sito As Process = Process.Start(avvio)

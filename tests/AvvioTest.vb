@@ -14,8 +14,7 @@ Public Class AvvioTest
                           Using programma As Process = AvviaProgramma(radice, "silenzioso=1|")
                               Assert.True(programma.WaitForExit(60000))
                           End Using
-                          Dim nome As String = Path.Combine(radice, "progra", "aggint.txt")
-                          Assert.Equal(aggint, If(File.Exists(nome), File.ReadAllText(nome).Trim(), Nothing))
+                          Assert.Equal(aggint, If(File.Exists(Path.Combine(radice, "progra", "aggint.txt")), Leggi(radice, "progra\aggint.txt"), Nothing))
                       End Sub)
     End Sub
 
