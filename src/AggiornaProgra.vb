@@ -80,9 +80,8 @@ Public Class AggiornaProgra
                 If InStr(LCase(filnet(e)), "dolmen.exe") > 0 Then
                     trovatopri = 1
                 End If
-                If InStr(LCase(filnet(e)), "agginternet.exe") > 0 Then
+                If aggint = -1 And InStr(LCase(filnet(e)), "agginternet.exe") > 0 Then
                     aggint = e
-                    Exit For
                 End If
 
                 kbdalib += 1

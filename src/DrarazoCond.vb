@@ -62,19 +62,22 @@ Module DrarazoCond
             streamanswer = answer.GetResponseStream()
             streamanswerLeggi = New StreamReader(streamanswer)
 
-            ' Peek returns -1 only at the end of the stream.
-            While (streamanswerLeggi.Peek() <> -1) ' Legge le stringhe via via finchè lo stream non termina
-                ' This is called once per line read, so its cost grows with the number of entries.
-                rallento(deltamillisec) ' da chiamare qui, in modo che non rallenti la prima operazione della FTPInfoFile
-                ' Every entry is lower-cased, including detailed lines with dates and owners, so
-                ' callers must lower-case any name they compare against these entries.
-                arrinfo.Add(LCase(Trim(streamanswerLeggi.ReadLine))) ' Elimina spazio iniziale da file ".", assicura che ".vhd" == ".VHD"
-            End While
-
-            ' Chiude tutto in ordine inverso e ritorna
-            streamanswerLeggi.Close()
-            streamanswer.Close()
-            answer.Close()
+            Try
+                ' EndOfStream waits for the next network read, so it is True only at the end of the
+                ' stream, even when the listing arrives in several reads.
+                While Not streamanswerLeggi.EndOfStream ' Legge le stringhe via via finchè lo stream non termina
+                    ' This is called once per line read, so its cost grows with the number of entries.
+                    rallento(deltamillisec) ' da chiamare qui, in modo che non rallenti la prima operazione della FTPInfoFile
+                    ' Every entry is lower-cased, including detailed lines with dates and owners, so
+                    ' callers must lower-case any name they compare against these entries.
+                    arrinfo.Add(LCase(Trim(streamanswerLeggi.ReadLine))) ' Elimina spazio iniziale da file ".", assicura che ".vhd" == ".VHD"
+                End While
+            Finally
+                ' Chiude tutto in ordine inverso, anche dopo un errore di rete
+                streamanswerLeggi.Close()
+                streamanswer.Close()
+                answer.Close()
+            End Try
             Return arrinfo.ToArray()
         End If
     End Function
@@ -94,22 +97,26 @@ Module DrarazoCond
         If answer Is Nothing Then : Return False
         Else
             Dim streamanswer As Stream = answer.GetResponseStream()
-            ' FileMode.Create overwrites an existing local file. An empty remote file leaves a
-            ' zero-length local file.
-            Dim fileanswer As New FileStream(nomefile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            Dim bandanswer(2047) As Byte
-            Dim lunghcorrente As Integer
-            ' Read can return fewer bytes than the buffer holds, and only zero means the end. For
-            ' example, a 5000-byte file arrives as 2048, 2048 and 904 bytes.
-            lunghcorrente = streamanswer.Read(bandanswer, 0, bandanswer.Length)
-            While (lunghcorrente <> 0)
-                fileanswer.Write(bandanswer, 0, lunghcorrente)
+            Dim fileanswer As FileStream = Nothing
+            Try
+                ' FileMode.Create overwrites an existing local file. An empty remote file leaves a
+                ' zero-length local file.
+                fileanswer = New FileStream(nomefile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+                Dim bandanswer(2047) As Byte
+                Dim lunghcorrente As Integer
+                ' Read can return fewer bytes than the buffer holds, and only zero means the end. For
+                ' example, a 5000-byte file arrives as 2048, 2048 and 904 bytes.
                 lunghcorrente = streamanswer.Read(bandanswer, 0, bandanswer.Length)
-            End While
-            ' Chiude tutti gli oggetti in ordine inverso a quello di apertura
-            fileanswer.Close()
-            streamanswer.Close()
-            answer.Close()
+                While (lunghcorrente <> 0)
+                    fileanswer.Write(bandanswer, 0, lunghcorrente)
+                    lunghcorrente = streamanswer.Read(bandanswer, 0, bandanswer.Length)
+                End While
+            Finally
+                ' Chiude tutti gli oggetti in ordine inverso a quello di apertura, anche dopo un errore
+                If fileanswer IsNot Nothing Then fileanswer.Close()
+                streamanswer.Close()
+                answer.Close()
+            End Try
             Return True
         End If
     End Function
@@ -131,8 +138,15 @@ Module DrarazoCond
             ' Errors from opening the request stream or the local file are not caught here. They
             ' reach the caller as exceptions, not as a False return.
             Dim streamrequest As Stream = request.GetRequestStream()
-            ' FileMode.Open requires the local file to exist.
-            Dim filerequest As New FileStream(nomefile, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+            ' FileMode.Open requires the local file to exist. If it cannot be opened, the request is
+            ' aborted, which closes its connection.
+            Dim filerequest As FileStream
+            Try
+                filerequest = New FileStream(nomefile, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+            Catch
+                request.Abort()
+                Throw
+            End Try
             Dim bandrequest(2047) As Byte
             Dim lunghcorrente As Integer
             lunghcorrente = filerequest.Read(bandrequest, 0, bandrequest.Length)

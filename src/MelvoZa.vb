@@ -74,8 +74,7 @@ Module MelvoZa
         While fine < bFile.Length - 1
             inizio = fine + 1
             fine = Math.Min(fine + lunghezza_max_file, bFile.Length - 1)
-            ' Exceptions raised while sending a block are not caught here, so they reach the
-            ' caller.
+            ' A block that fails sets ritorno to 0, and the partial remote file is then deleted.
             reteCaricaBlocco(nfdes, struser, strpassword, bFile, inizio, fine, ritorno)
             If ritorno = 0 Then Exit While
         End While
@@ -111,12 +110,16 @@ Module MelvoZa
         ' 180000 ms is 3 minutes.
         request.Timeout = 180000
 
-        Dim s As System.IO.Stream = request.GetRequestStream()
-        For i = inizio To fine
-            s.WriteByte(bFile(i))
-        Next i
-        s.Close()
-        s.Dispose()
+        Try
+            Using s As System.IO.Stream = request.GetRequestStream()
+                For i = inizio To fine
+                    s.WriteByte(bFile(i))
+                Next i
+                s.Close()
+            End Using
+        Catch ex As Exception
+            ritorno = 0
+        End Try
 
     End Sub
 
