@@ -5,7 +5,7 @@ Imports System.Security
 Imports System.Threading
 Imports Microsoft.VisualBasic
 
-Module DrarazoCond
+Module FunzioniFTP
 
     '''<summary>
     ''' Cancella un file sul filesystem remoto.

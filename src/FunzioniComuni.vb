@@ -4,7 +4,7 @@ Imports System.Net
 ''' <summary>
 ''' Shared FTP transfer routines and parsers for remote listing entries and for local file data.
 ''' </summary>
-Module MelvoZa
+Module FunzioniComuni
     ''' <summary>
     ''' carattere che maschera the "\"
     ''' </summary>
@@ -80,7 +80,7 @@ Module MelvoZa
         End While
         If ritorno = 0 Then
             ritorno = 0
-            If DrarazoCond.FTPCancellaFile(nfdes, struser, strpassword) = False Then _
+            If FunzioniFTP.FTPCancellaFile(nfdes, struser, strpassword) = False Then _
             MsgBox("Errore nel cancellare il file " & vbCr & nfdes, vbInformation, "CANCELLAZIONE FILE IN RETE MALCARICATO")
 
         End If
