@@ -24,17 +24,17 @@ Public Class AggiornaProgra
 
     Sub reportutente(ByVal nronet As Integer, ByVal filnet() As String, ByVal chefare As Integer, Optional ByVal ritorno As Integer = 1)
         Dim dim1net As Integer = 0
-        Dim diroot As String = ""
         Dim dir1net As String = ""
-        Dim ver1net As String = ""
+        Dim data1net As String = ""
+        Dim ora1net As String = ""
         Dim nf1net As String = ""
         Dim dim1loc As Integer = 0
+        Dim ora1loc As String = ""
+        Dim data1loc As String = ""
         Dim dir1loc As String = ""
-        Dim ver1loc As String = ""
-        Dim dtfil1loc As String = ""
         Dim filloc As String = ""
-        Dim tie1loc As Integer
-        Dim tie1locfil As Integer
+        Dim sec1net As Integer
+        Dim sec1loc As Integer
         Dim dasc As Integer = 0
         Dim daup() As Integer
         Dim kbdalib As Integer = 0
@@ -53,11 +53,11 @@ Public Class AggiornaProgra
             daup(e) = 0
 
             'leggo i dati del file da scaricare
-            If datifilnet_(filnet(e), diroot, dim1net, dir1net, ver1net, tie1loc, nf1net) = False Then Exit Sub
+            If datifilnet_(filnet(e), dir1net, dim1net, data1net, ora1net, sec1net, nf1net) = False Then Exit Sub
 
             'cerco il file direttamente nela cartella di root del programma in uso
-            If diroot <> "" Then
-                filloc = dirootloc & "\" & diroot & "\" & nf1net
+            If dir1net <> "" Then
+                filloc = dirootloc & "\" & dir1net & "\" & nf1net
             Else
                 filloc = dirootloc & "\" & nf1net
             End If
@@ -65,14 +65,14 @@ Public Class AggiornaProgra
             'se il file è presente verifica se vano aggiornato
             If Dir(filloc) <> "" Then
                 Dim infofi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(filloc)
-                If datifilloc_(dirootloc, infofi, dtfil1loc, dim1loc, ver1loc, dir1loc, tie1locfil, filloc) = False Then Exit Sub
+                If datifilloc_(dirootloc, infofi, dir1loc, dim1loc, data1loc, ora1loc, sec1loc, filloc) = False Then Exit Sub
                 dasc = 1
             Else
                 dasc = 0
             End If
 
             'se data versione e/o dimensioni file sono differenti marca il file come da ascaricare
-            If dir1net <> ver1loc Or Math.Abs(tie1loc - tie1locfil) > DIFFMAX Or dasc = 0 Then
+            If data1net <> data1loc Or Math.Abs(sec1net - sec1loc) > DIFFMAX Or dasc = 0 Then
                 daup(e) = 1
 
                 'individua se ci sono (prima di terminare i controlli) i due programmi principali che sono installati direttamente in dolmen4_3
@@ -112,12 +112,12 @@ Public Class AggiornaProgra
 
             For e As Integer = 0 To nronet - 1
                 If daup(e) = 1 Then
-                    If datifilnet_(filnet(e), diroot, dim1net, dir1net, ver1net, tie1loc, nf1net) = False Then Exit Sub
-                    Listb1.Items.Add(diroot & "\" & nf1net)
+                    If datifilnet_(filnet(e), dir1net, dim1net, data1net, ora1net, sec1net, nf1net) = False Then Exit Sub
+                    Listb1.Items.Add(dir1net & "\" & nf1net)
                     Listb1.SelectedIndex = Listb1.Items.Count - 1
                     Listb1.Refresh()
                     If chefare = 1 Then
-                        controllaCartelle(dirootloc, dirootloc & "\" & CartellaVera_(diroot) & "\" & nf1net, 0, 1, ritorno)
+                        controllaCartelle(dirootloc, dirootloc & "\" & CartellaVera_(dir1net) & "\" & nf1net, 0, 1, ritorno)
                         If ritorno = 0 Then Exit Sub
                         If scaricafile_(filnet(e)) = False Then Exit For
                     End If
@@ -161,15 +161,15 @@ Public Class AggiornaProgra
 
     Function scaricafile_(ByVal filnet As String) As Boolean
         Dim ritdl As Integer
-        Dim canc As Integer = 0
-        Dim ver1net As String = ""
+        Dim sec1net As Integer = 0
+        Dim data1net As String = ""
         Dim nf1net As String = ""
-        Dim tie1net As Integer = 0
+        Dim dim1net As Integer = 0
         Dim nf1locver As String = ""
         Dim dir1 As String = ""
         Dim dtmodfiloc As Date
-        Dim verlco As String = ""
-        datifilnet_(filnet, dir1, tie1net, ver1net, verlco, canc, nf1net)
+        Dim ora1net As String = ""
+        datifilnet_(filnet, dir1, dim1net, data1net, ora1net, sec1net, nf1net)
         If LCase(nf1net) = "agginternet.exe" Then nf1locver = nf1net & ".tmp" Else nf1locver = nf1net
 
         dir1 = dirootloc & "\" & dir1
@@ -192,7 +192,7 @@ Public Class AggiornaProgra
         End If
 
         ZipDecomprimiFile(dirtmploc & "\" & filnet, dir1 & "\" & nf1locver)
-        dtmodfiloc = New Date(CInt(Mid(ver1net, 1, 4)), CInt(Mid(ver1net, 5, 2)), CInt(Mid(ver1net, 7, 2)), CInt(Mid(verlco, 1, 2)), CInt(Mid(verlco, 3, 2)), CInt(Mid(verlco, 5, 2)))
+        dtmodfiloc = New Date(CInt(Mid(data1net, 1, 4)), CInt(Mid(data1net, 5, 2)), CInt(Mid(data1net, 7, 2)), CInt(Mid(ora1net, 1, 2)), CInt(Mid(ora1net, 3, 2)), CInt(Mid(ora1net, 5, 2)))
         System.IO.File.SetLastWriteTime(dir1 & "\" & nf1locver, dtmodfiloc)
         Kill(dirtmploc & "\" & filnet)
         Return True
