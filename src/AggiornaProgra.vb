@@ -8,13 +8,13 @@ Public Class AggiornaProgra
 
 
     Sub aggiornamento(ByVal chefare As Integer, Optional ByRef ritorno As Integer = 1)
-        Dim filnet(10000) As String
-        Dim nomfillis As String = dirtmploc & "\listafile.txt"
+        Dim filnet(DIM001) As String
+        Dim nomfillis As String = dirtmploc & "\" & NFLIST
         ritorno = 1
         Dim nronet As Integer
 
         If Dir(nomfillis) <> "" Then Kill(nomfillis)
-        scaricadarete(dirvernet & "/listafile.txt", nomfillis, ritorno)
+        scaricadarete(dirvernet & "/" & NFLIST, nomfillis, ritorno)
 
         If ritorno = 0 Then Exit Sub
         If letturafilelista_(nomfillis, nronet, filnet) = False Then Exit Sub
@@ -42,7 +42,7 @@ Public Class AggiornaProgra
         Dim link As String = ""
         Dim aggint As Integer = -1
         Dim trovatopri As Integer = 0
-        ReDim daup(10000)
+        ReDim daup(DIM001)
         ritorno = 1
 
         trovatomenu_c.Visible = False
@@ -95,14 +95,14 @@ Public Class AggiornaProgra
             If chefare = 0 Then
                 If silenzioso = 0 Then MsgBox("Per procedere occorre aggiornare questo programma: " & vbCr &
                                               "premi <Scarica Aggiornamenti> ed esegui nuvamente <A> (Aggiornamenti Internet).",
-                                              MsgBoxStyle.Information, "AGGIORNAMENTI DOLMEN-OMNIAIS DA INTERNET")
+                                              MsgBoxStyle.Information, TITOLOPROG)
             Else
                 'aggiornamento
                 If scaricafile_(filnet(aggint)) = True Then
                     kbdalib -= 1
                     scriviAggintPerMenu(kbdalib)
                     MsgBox("Aggiornamento effettuato." & vbCr &
-                           "Eseguire nuvamente <A> (Aggiornamenti Internet)", MsgBoxStyle.Information, "AGGIORNAMENTI DOLMEN-OMNIAIS DA INTERNET")
+                           "Eseguire nuvamente <A> (Aggiornamenti Internet)", MsgBoxStyle.Information, TITOLOPROG)
                     End
                 End If
             End If
@@ -136,12 +136,12 @@ Public Class AggiornaProgra
                                "ATTENZIONE: questo aggiornamento comprende il menu principale, occorre chiuderlo prima di procedere."
                     End If
 
-                    MsgBox(link, MsgBoxStyle.Information, "AGGIORNAMENTI DOLMEN-OMNIAIS DA INTERNET")
+                    MsgBox(link, MsgBoxStyle.Information, TITOLOPROG)
                     nf1_c.Text = "Numero file da aggiornare : " & kbdalib
                     kb1_c.Text = "Dimensioni in byte (non compressi)    : " & kbdavid
                 End If
             Else
-                MsgBox("Numero file aggiornati : " & kbdalib & vbCr & "Dimensioni in byte : " & kbdavid, MsgBoxStyle.Information, "AGGIORNAMENTI DOLMEN-OMNIAIS DA INTERNET")
+                MsgBox("Numero file aggiornati : " & kbdalib & vbCr & "Dimensioni in byte : " & kbdavid, MsgBoxStyle.Information, TITOLOPROG)
                 Listb1.Items.Clear()
                 nf1_c.Text = "Numero file da aggiornare : 0"
                 kb1_c.Text = "Dimensioni file (byte)    : 0"
@@ -200,7 +200,7 @@ Public Class AggiornaProgra
 errore:
         MsgBox("Errore nella copia del programma : " & nf1locver & vbCr &
                 "E' molto probabile che sia in esecuzione!" & vbCr &
-               "Chiudere l'applicazione e riprovare.", MsgBoxStyle.Exclamation, "AGGIORNAMENTI DOLMEN-OMNIAIS DA INTERNET")
+               "Chiudere l'applicazione e riprovare.", MsgBoxStyle.Exclamation, TITOLOPROG)
         Return False
     End Function
 

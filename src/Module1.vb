@@ -106,7 +106,7 @@ Module Module1
 
     Public Sub settaditta()
         dirvernet = My.Settings.sitoaggiornamenti
-        dirvernet &= "masternet\v" & Replace(reldolmen, ".", "_")
+        dirvernet &= DIRMADRENET & "\v" & Replace(reldolmen, ".", "_")
         dirootnet = dirvernet & "/dolmen" & Replace(reldolmen, ".", "_")
     End Sub
      
