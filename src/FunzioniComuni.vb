@@ -6,12 +6,12 @@ Imports System.Net
 ''' </summary>
 Module FunzioniComuni
     ''' <summary>
-    ''' carattere che maschera the "\"
+    ''' carattere che maschera il "\"
     ''' </summary>
     ''' <remarks></remarks>
     Public Const CARBS = "8"
     ''' <summary>
-    ''' carattere che maschera the "_"
+    ''' carattere che maschera il "_"
     ''' </summary>
     ''' <remarks></remarks>
     Public Const CARTB = "7"
@@ -79,7 +79,6 @@ Module FunzioniComuni
             If ritorno = 0 Then Exit While
         End While
         If ritorno = 0 Then
-            ritorno = 0
             If FunzioniFTP.FTPCancellaFile(nfdes, struser, strpassword) = False Then _
             MsgBox("Errore nel cancellare il file " & vbCr & nfdes, vbInformation, "CANCELLAZIONE FILE IN RETE MALCARICATO")
 
@@ -450,13 +449,7 @@ Module FunzioniComuni
     ''' <remarks></remarks>
     Public Function EstensioneNO_(ByVal nome As String) As String
         ' Only text longer than 3 characters loses "_a1", so "_a1" alone is returned as is.
-        Dim num As Integer
         If nome.Length > 3 AndAlso Right(nome, 3) = "_a1" Then
-            num = 1
-        Else
-            num = 0
-        End If
-        If num Then
             Return Left(nome, Len(nome) - 3)
         Else
             Return nome
@@ -470,13 +463,7 @@ Module FunzioniComuni
     ''' <remarks></remarks>
     Public Function EstensioneSI_(ByVal nome As String) As String
         ' Adds "_a1" only once, so calling it again changes nothing.
-        Dim num As Integer
         If nome.Length > 3 AndAlso Right(nome, 3) = "_a1" Then
-            num = 1
-        Else
-            num = 0
-        End If
-        If num Then
             Return nome
         Else
             Return nome & "_a1"
