@@ -22,7 +22,8 @@ Module FunzioniFTP
         Dim answer As FtpWebResponse = FTPOttieniRisposta(serverUri, username, password, WebRequestMethods.Ftp.DeleteFile)
         ' True only means the server answered without error. The response is closed to release the
         ' connection.
-        If answer Is Nothing Then : FTPCancellaFile = False
+        If answer Is Nothing Then
+            FTPCancellaFile = False
         Else
             answer.Close()
             FTPCancellaFile = True
@@ -57,7 +58,8 @@ Module FunzioniFTP
         End If
         ' Failure returns an empty array, not Nothing, so callers cannot tell an empty folder from
         ' a failed request.
-        If answer Is Nothing Then : Return arrinfo.ToArray()
+        If answer Is Nothing Then
+            Return arrinfo.ToArray()
         Else
             streamanswer = answer.GetResponseStream()
             streamanswerLeggi = New StreamReader(streamanswer)
@@ -94,7 +96,8 @@ Module FunzioniFTP
     '''</summary>
     Public Function FTPDownloadFile(serverUri As System.Uri, username As String, password As String, nomefile As String) As Boolean
         Dim answer As FtpWebResponse = FTPOttieniRisposta(serverUri, username, password, WebRequestMethods.Ftp.DownloadFile)
-        If answer Is Nothing Then : Return False
+        If answer Is Nothing Then
+            Return False
         Else
             Dim streamanswer As Stream = answer.GetResponseStream()
             Dim fileanswer As FileStream = Nothing
@@ -133,7 +136,8 @@ Module FunzioniFTP
     '''</summary>
     Public Function FTPUploadFile(serverUri As System.Uri, username As String, password As String, nomefile As String) As Boolean
         Dim request As FtpWebRequest = FTPOttieniRichiesta(serverUri, username, password, WebRequestMethods.Ftp.UploadFile)
-        If request Is Nothing Then : FTPUploadFile = False
+        If request Is Nothing Then
+            FTPUploadFile = False
         Else
             ' Errors from opening the request stream or the local file are not caught here. They
             ' reach the caller as exceptions, not as a False return.
@@ -175,7 +179,8 @@ Module FunzioniFTP
     Public Function FTPCreaCartella(serverUri As System.Uri, username As String, password As String) As Boolean
         ' Any server refusal, whatever the cause, comes back as False.
         Dim answer As FtpWebResponse = FTPOttieniRisposta(serverUri, username, password, WebRequestMethods.Ftp.MakeDirectory)
-        If answer Is Nothing Then : FTPCreaCartella = False
+        If answer Is Nothing Then
+            FTPCreaCartella = False
         Else
             answer.Close()
             FTPCreaCartella = True
@@ -194,7 +199,8 @@ Module FunzioniFTP
     '''</summary>
     Public Function FTPCancellaCartella(serverUri As System.Uri, username As String, password As String) As Boolean
         Dim answer As FtpWebResponse = FTPOttieniRisposta(serverUri, username, password, WebRequestMethods.Ftp.RemoveDirectory)
-        If answer Is Nothing Then : FTPCancellaCartella = False
+        If answer Is Nothing Then
+            FTPCancellaCartella = False
         Else
             answer.Close()
             FTPCancellaCartella = True
@@ -284,7 +290,8 @@ Module FunzioniFTP
                     Dim lunghcorrente As Integer
                     While True
                         lunghcorrente = zipdaFile.Read(band, 0, band.Length)
-                        If (lunghcorrente = 0) Then : Exit While
+                        If (lunghcorrente = 0) Then
+                            Exit While
                         End If
                         deflateStream.Write(band, 0, lunghcorrente)
                     End While
@@ -312,7 +319,8 @@ Module FunzioniFTP
                     While True
                         ' The count of 4096 must match the length of band.
                         lunghcorrente = deflateStream.Read(band, 0, 4096)
-                        If (lunghcorrente = 0) Then : Exit While
+                        If (lunghcorrente = 0) Then
+                            Exit While
                         End If
                         zipdaFile.Write(band, 0, lunghcorrente)
                     End While

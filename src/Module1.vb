@@ -11,7 +11,7 @@ Module Module1
     Public DIFFMAX As Integer = 30
     Public disattivaclick As Boolean = False
     Public reldolmen As String = "4.3"
-    Public dirvernet As String = "httpd://www.updates.example/masternet/v4_3"
+    Public dirvernet As String = "http://www.updates.example/masternet/v4_3"
     Public dirootloc As String = "c:\dolmen4_3"
     Public dirproloc As String = "c:\dolmen4_3\progra"
     Public dircusloc As String = "c:\dolmen4_3\custom"
