@@ -266,7 +266,6 @@ Module FunzioniComuni
     Public Function recordfiledati(ByVal riga As String, ByVal ident As String, ByRef dato As String, ByRef indici() As Integer) As Integer
         Dim trovato As Integer = 0
         Dim poscom As Integer
-        Dim num As Integer
         ident = "[" & LCase(ident)
         Dim s As String = Trim(LCase(riga))
         Dim car As String
